@@ -1,0 +1,3 @@
+CREATE TABLE Products (ProductID INTEGER PRIMARY KEY, UnitsInStock INTEGER NOT NULL);
+CREATE TABLE Orders (CustomerID TEXT NOT NULL, ProductID INTEGER NOT NULL, Quantity INTEGER NOT NULL, UnitPrice REAL NOT NULL, Discount REAL NOT NULL);
+INSERT INTO Products (ProductID, UnitsInStock) VALUES (1, 10), (2, 25), (3, 0);
